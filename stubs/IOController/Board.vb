@@ -14,10 +14,6 @@ Public Class Board
     ''' <summary>A lost board reads the requests and answers none.</summary>
     Public Lost As Boolean
 
-    Public Sub New()
-        Written(&H32) = &HFF 'Port 2 pins are inputs until TRIS2 is written
-    End Sub
-
     Public Function Answer(ByVal request As String) As String
         Dim address As Integer = Convert.ToInt32(request.Substring(1, 2), 16)
         Select Case address
