@@ -112,39 +112,39 @@ Public Class RS232IO
         ' P2.6 it falls to the input branch. Example: P2_1_mode = 2, P2_0_mode = 0 and the rest 1
         ' give &HFC and enable PWM0.
         Dim TrisData As Byte = 255
-        m_Port0 = 0
-        m_Port1 = 0
-        m_Port2 = 0
-        m_Analog0 = 0
-        m_Analog1 = 0
-        m_Analog2 = 0
-        m_Analog3 = 0
-        m_Analog4 = 0
-        ' 510 is half of the 1020 maximum, and 1500 µs below is the midpoint of the 200 to 2800
-        ' servo range.
-        m_PWM0_DUTY = 510
-        m_PWM1_DUTY = 510
-        m_PWM0_START = False
-        m_PWM1_START = False
-        m_PWM0_enabled = False
-        m_PWM1_enabled = False
-        m_SERVO0_enabled = False
-        m_SERVO1_enabled = False
-        m_SERVO2_enabled = False
-        m_SERVO3_enabled = False
-        m_SERVO0_PULSE = 1500
-        m_SERVO1_PULSE = 1500
-        m_SERVO2_PULSE = 1500
-        m_SERVO3_PULSE = 1500
-        m_SERVO0_START = False
-        m_SERVO1_START = False
-        m_SERVO2_START = False
-        m_SERVO3_START = False
-        m_FreqCounter0 = 0
-        m_FreqCounter1 = 0
-        m_FreqCounterTimeBase = 20
         m_comport = ComPortNumber
         If m_connected = False Then
+            m_Port0 = 0
+            m_Port1 = 0
+            m_Port2 = 0
+            m_Analog0 = 0
+            m_Analog1 = 0
+            m_Analog2 = 0
+            m_Analog3 = 0
+            m_Analog4 = 0
+            ' 510 is half of the 1020 maximum, and 1500 µs below is the midpoint of the 200 to 2800
+            ' servo range.
+            m_PWM0_DUTY = 510
+            m_PWM1_DUTY = 510
+            m_PWM0_START = False
+            m_PWM1_START = False
+            m_PWM0_enabled = False
+            m_PWM1_enabled = False
+            m_SERVO0_enabled = False
+            m_SERVO1_enabled = False
+            m_SERVO2_enabled = False
+            m_SERVO3_enabled = False
+            m_SERVO0_PULSE = 1500
+            m_SERVO1_PULSE = 1500
+            m_SERVO2_PULSE = 1500
+            m_SERVO3_PULSE = 1500
+            m_SERVO0_START = False
+            m_SERVO1_START = False
+            m_SERVO2_START = False
+            m_SERVO3_START = False
+            m_FreqCounter0 = 0
+            m_FreqCounter1 = 0
+            m_FreqCounterTimeBase = 20
             Try
                 SerialPort1.PortName = "COM" & m_comport
                 SerialPort1.BaudRate = 19200

@@ -235,8 +235,9 @@ Public Class SerialTests
         Assert.Equal({"Error: StartIOConnection"}, Boxes(Sub() io.StartIOConnection(Com, 1, 1, 1, 1, 1, 1, 1, 1)))
         Assert.Equal({"#000000"}, Sent(0))
         Board.Lost = False
-        Start()
+        Start(p2_1:=2)
         Assert.Equal({"Error: StartIOConnection"}, Boxes(Sub() io.StartIOConnection(Com, 1, 1, 1, 1, 1, 1, 1, 1)))
-        Assert.Equal(11, Board.Received.Count)
+        Assert.Empty(Boxes(Sub() io.PWM0_Start()))
+        Assert.Equal({"#5081FE"}, Sent(11))
     End Sub
 End Class
