@@ -333,17 +333,17 @@ Public Class RS232IO
     ''' exactly 7 characters.
     ''' </summary>
     Private Sub SendPacket(ByVal address As Byte, ByVal byte1 As Byte, ByVal byte0 As Byte)
-        Dim strc2 As String
-        Dim strc1 As String
-        Dim strc0 As String
-        strc2 = Hex(address)
-        If Len(strc2) < 2 Then strc2 = "0" & strc2
-        strc1 = Hex(byte1)
-        If Len(strc1) < 2 Then strc1 = "0" & strc1
-        strc0 = Hex(byte0)
-        If Len(strc0) < 2 Then strc0 = "0" & strc0
+        Dim AddressHex As String
+        Dim Byte1Hex As String
+        Dim Byte0Hex As String
+        AddressHex = Hex(address)
+        If Len(AddressHex) < 2 Then AddressHex = "0" & AddressHex
+        Byte1Hex = Hex(byte1)
+        If Len(Byte1Hex) < 2 Then Byte1Hex = "0" & Byte1Hex
+        Byte0Hex = Hex(byte0)
+        If Len(Byte0Hex) < 2 Then Byte0Hex = "0" & Byte0Hex
         Try
-            SerialPort1.Write("#" & strc2 & strc1 & strc0)
+            SerialPort1.Write("#" & AddressHex & Byte1Hex & Byte0Hex)
         Catch ex As Exception
             MsgBox("RS-232 Communication Error!  IO Connection will now be stopped. Restart IO Connection manually with StartIOConnection method OR Restart Application to resume proper communication with IO Controller", vbOKOnly + vbExclamation, "Error")
             ' Clearing m_connected makes every public method do nothing until StartIOConnection
@@ -361,17 +361,17 @@ Public Class RS232IO
     ''' every later read is shifted onto the wrong reply.
     ''' </summary>
     Private Sub ReadPacket()
-        Dim Data1 As Byte
+        Dim ReceivedByte As Byte
         Dim Data As String = ""
         Dim Addr As String = ""
         Dim byte1 As String = ""
         Dim byte0 As String = ""
-        Dim strc As String
+        Dim ValueHex As String
         Dim i As Integer = 0
         Try
             For i = 1 To 7
-                Data1 = SerialPort1.ReadByte
-                Data = Data & Chr(Data1)
+                ReceivedByte = SerialPort1.ReadByte
+                Data = Data & Chr(ReceivedByte)
             Next
             ' Length is always 7 after the loop, so the check rests on the leading "#". A frame
             ' without it is ignored and the cached values stay as they were.
@@ -393,32 +393,32 @@ Public Class RS232IO
                     Case "22" 'UART_ID_READ_PORT2
                         m_Port2 = CInt("&h" & byte0)
                     Case "40" 'UART_ID_READ_F_Cntr0
-                        strc = byte1 & byte0
-                        m_FreqCounter0 = CLng("&h" & strc)
+                        ValueHex = byte1 & byte0
+                        m_FreqCounter0 = CLng("&h" & ValueHex)
                     Case "41"  'UART_ID_READ_F_Cntr1
-                        strc = byte1 & byte0
-                        m_FreqCounter1 = CLng("&h" & strc)
+                        ValueHex = byte1 & byte0
+                        m_FreqCounter1 = CLng("&h" & ValueHex)
                     Case "4E" 'UART_ID_ERR_F_Cntr0
                         ' Error replies 4E and 4F store -1 in place of a count.
                         m_FreqCounter0 = -1
                     Case "4F" 'UART_ID_ERR_F_Cntr1
                         m_FreqCounter1 = -1
                     Case "60" 'UART_ID_READ_AN0
-                        strc = byte1 & byte0
+                        ValueHex = byte1 & byte0
                         ' The reply "#6003FF" gives "03FF", i.e. &H03FF = 1023.
-                        m_Analog0 = Val("&h" & strc)
+                        m_Analog0 = Val("&h" & ValueHex)
                     Case "61" 'UART_ID_READ_AN1
-                        strc = byte1 & byte0
-                        m_Analog1 = Val("&h" & strc)
+                        ValueHex = byte1 & byte0
+                        m_Analog1 = Val("&h" & ValueHex)
                     Case "62" 'UART_ID_READ_AN12
-                        strc = byte1 & byte0
-                        m_Analog2 = Val("&h" & strc)
+                        ValueHex = byte1 & byte0
+                        m_Analog2 = Val("&h" & ValueHex)
                     Case "63" 'UART_ID_READ_AN13
-                        strc = byte1 & byte0
-                        m_Analog3 = Val("&h" & strc)
+                        ValueHex = byte1 & byte0
+                        m_Analog3 = Val("&h" & ValueHex)
                     Case "64" 'UART_ID_READ_AN4
-                        strc = byte1 & byte0
-                        m_Analog4 = Val("&h" & strc)
+                        ValueHex = byte1 & byte0
+                        m_Analog4 = Val("&h" & ValueHex)
                 End Select
             End If
         Catch ex As Exception
