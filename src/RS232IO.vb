@@ -403,20 +403,20 @@ Public Class RS232IO
                         m_FreqCounter0 = -1
                     Case "4F" 'UART_ID_ERR_F_Cntr1
                         m_FreqCounter1 = -1
-                    Case "60" 'UART_ID_READ_AN0
+                    Case "60" 'UART_ID_READ_AN_0
                         ValueHex = byte1 & byte0
                         ' The reply "#6003FF" gives "03FF", i.e. &H03FF = 1023.
                         m_Analog0 = Val("&h" & ValueHex)
-                    Case "61" 'UART_ID_READ_AN1
+                    Case "61" 'UART_ID_READ_AN_1
                         ValueHex = byte1 & byte0
                         m_Analog1 = Val("&h" & ValueHex)
-                    Case "62" 'UART_ID_READ_AN12
+                    Case "62" 'UART_ID_READ_AN_2
                         ValueHex = byte1 & byte0
                         m_Analog2 = Val("&h" & ValueHex)
-                    Case "63" 'UART_ID_READ_AN13
+                    Case "63" 'UART_ID_READ_AN_3
                         ValueHex = byte1 & byte0
                         m_Analog3 = Val("&h" & ValueHex)
-                    Case "64" 'UART_ID_READ_AN4
+                    Case "64" 'UART_ID_READ_AN_4
                         ValueHex = byte1 & byte0
                         m_Analog4 = Val("&h" & ValueHex)
                 End Select
@@ -820,7 +820,7 @@ Public Class RS232IO
             If m_PWM0_enabled Then
                 Dim pwmw As Integer
                 ' Adding &H0 leaves bit 15 clear, which tells the board to stop. The stored duty
-                ' is kept, and PWM1_Start sends it again.
+                ' is kept, and PWM0_Start sends it again.
                 pwmw = m_PWM0_DUTY + &H0
                 LowByte = pwmw And &HFF
                 HighByte = (pwmw And &HFF00) / 256
